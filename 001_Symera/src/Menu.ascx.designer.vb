@@ -19,5 +19,5 @@ Partial Public Class Menu
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents MainMenu As Global.Microsoft.Web.UI.WebControls.TabStrip
+    Protected WithEvents MainMenu As Global.SimpleTabStrip.TabStrip
 End Class
