@@ -1,11 +1,20 @@
 Imports System.Web.Hosting
+
+''' <summary>
+''' Runs each test inside an ASP.NET application (root site/, assemblies in site/bin), where
+''' HttpContext, Cache, Server and web.config work as they do in the site. A test starts with
+''' "If Hosted.Forward() Then Return": in the runner's domain it hands the test to the
+''' application's domain and returns; there it goes on.
+''' </summary>
 Public Class Hosted
     Inherits MarshalByRefObject
     Private Shared Host As Hosted
 
     Public Shared Function Forward() As Boolean
         If AppDomain.CurrentDomain.GetData(".appPath") IsNot Nothing Then Return False
-        If Host Is Nothing Then Host = ApplicationHost.CreateApplicationHost(GetType(Hosted), "/", IO.Path.GetDirectoryName(TestContext.CurrentContext.TestDirectory))
+        If Host Is Nothing Then
+            Host = ApplicationHost.CreateApplicationHost(GetType(Hosted), "/", IO.Path.GetDirectoryName(TestContext.CurrentContext.TestDirectory))
+        End If
         Host.Invoke(TestContext.CurrentContext.Test.ClassName, TestContext.CurrentContext.Test.MethodName)
         Return True
     End Function
@@ -19,23 +28,12 @@ Public Class Hosted
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Makes HttpContext.Current a request for Default.aspx with the query, by the named user
+    ''' (anonymous when empty).
+    ''' </summary>
     Public Shared Sub Request(ByVal Query As String, Optional ByVal User As String = "")
         HttpContext.Current = New HttpContext(New SimpleWorkerRequest("Default.aspx", Query, New IO.StringWriter()))
         HttpContext.Current.User = New Security.Principal.GenericPrincipal(New Security.Principal.GenericIdentity(User), New String() {})
-    End Sub
-End Class
-
-Public Class Smoke
-    <Test> Public Sub Main()
-        If Hosted.Forward() Then Return
-        Hosted.Request("CatId=1")
-        Dim dp As New Symera.DataProvider
-        Console.WriteLine(dp.LoadSettings().PreLink)
-        Console.WriteLine(dp.LoginUser("admin", "admin"))
-        dp.AddCategory("Web", 0)
-        Console.WriteLine(dp.GetQuickNavFromCat(1))
-        Console.WriteLine(New Symera.SettingsProvider().LinkDirectoryName)
-        Console.WriteLine(HttpContext.Current.Server.MapPath("EmailTemplates\LinkAccepted.txt"))
-        Assert.AreEqual(1, 2)
     End Sub
 End Class
