@@ -89,10 +89,10 @@ Public Class admin_EditUser
 
     End Sub
 
-    Private Sub SaveChanges_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub SaveChanges_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim obj As New DataProvider()
         obj.UpdateUser(UserID, txtUsername.Text, txtRealName.Text, txtEmail.Text)
-        If Not IsNothing(txtPassword.Text) Then obj.ChangePassword(UserID, txtPassword.Text)
+        If txtPassword.Text <> "" Then obj.ChangePassword(UserID, txtPassword.Text)
 
         ' Goes back to the users task; PreLink supplies the start of the URL.
         Response.Redirect(New SettingsProvider().PreLink + "ctrl=admin&task=users")

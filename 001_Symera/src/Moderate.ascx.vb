@@ -19,6 +19,8 @@ Public Class Moderate
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Put user code to initialize the page here
+        ' On a postback the grid comes back from view state with the boxes as they were checked.
+        If Page.IsPostBack Then Exit Sub
         Dim DP As New DataProvider
         Dim ds As DataSet = DP.GetUnmoderatedLinks
         dgLinks.DataSource = ds

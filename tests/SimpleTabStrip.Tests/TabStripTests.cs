@@ -34,8 +34,8 @@ public class TabStripTests
         var selected = Regex.Matches(html, "class=\"SelectedTab\"[^>]*><a href=\"([^\"]*)\"");
         Assert.AreEqual(1, selected.Count);
         Assert.AreEqual("Default.aspx?TabId=2", selected[0].Groups[1].Value);
-        // Three tabs plus the filler cell that takes the rest of the row.
-        Assert.AreEqual(3, Regex.Matches(html, "class=\"Tab\"[^>]*><a ").Count);
+        // The two other tabs, then the filler cell that takes the rest of the row.
+        Assert.AreEqual(2, Regex.Matches(html, "class=\"Tab\"[^>]*><a ").Count);
         Assert.AreEqual(4, Regex.Matches(html, "<td").Count);
     }
 
