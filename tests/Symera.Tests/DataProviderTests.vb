@@ -6,10 +6,6 @@ Imports Symera
 ''' purpose, then the rules they rest on.
 ''' </summary>
 Public Class DataProviderTests
-    Private Shared Function Unique() As String
-        Return Guid.NewGuid().ToString("N").Substring(0, 8)
-    End Function
-
     ''' <summary>Registers the user, makes the next request theirs and returns their id.</summary>
     Private Shared Function SignIn(ByVal dp As DataProvider, ByVal Name As String, Optional ByVal Query As String = "") As Integer
         Assert.IsTrue(dp.CreateUser(Name, "secret", "Real " & Name, Name & "@example.org").Success)
@@ -35,7 +31,7 @@ Public Class DataProviderTests
 
     <Test> Public Sub BrowseCategories()
         If Hosted.Forward() Then Return
-        Dim dp As New DataProvider, n As String = Unique()
+        Dim dp As New DataProvider, n As String = Hosted.Unique()
         SignIn(dp, "browse" & n)
         Dim Main As Integer = AddCategory(dp, "Main" & n, 0)
         Dim SubCat As Integer = AddCategory(dp, "Sub" & n, Main)
@@ -64,7 +60,7 @@ Public Class DataProviderTests
 
     <Test> Public Sub Links()
         If Hosted.Forward() Then Return
-        Dim dp As New DataProvider, n As String = Unique()
+        Dim dp As New DataProvider, n As String = Hosted.Unique()
         SignIn(dp, "links" & n)
         Dim Cat As Integer = AddCategory(dp, "Links" & n, 0)
         Dim A As Integer = AddLink(dp, "A" & n, Cat), B As Integer = AddLink(dp, "B" & n, Cat)
@@ -103,7 +99,7 @@ Public Class DataProviderTests
 
     <Test> Public Sub SortColumnIsCheckedNotSpliced()
         If Hosted.Forward() Then Return
-        Dim dp As New DataProvider, n As String = Unique()
+        Dim dp As New DataProvider, n As String = Hosted.Unique()
         SignIn(dp, "sort" & n)
         Dim Cat As Integer = AddCategory(dp, "Sort" & n, 0)
         Dim A As Integer = AddLink(dp, "A" & n, Cat), B As Integer = AddLink(dp, "B" & n, Cat)
@@ -115,7 +111,7 @@ Public Class DataProviderTests
 
     <Test> Public Sub Search()
         If Hosted.Forward() Then Return
-        Dim dp As New DataProvider, n As String = Unique()
+        Dim dp As New DataProvider, n As String = Hosted.Unique()
         SignIn(dp, "search" & n)
         Dim Cat As Integer = AddCategory(dp, "Found" & n, 0)
         Dim LinkId As Integer = AddLink(dp, "Found" & n, Cat)
@@ -127,7 +123,7 @@ Public Class DataProviderTests
 
     <Test> Public Sub Attachments()
         If Hosted.Forward() Then Return
-        Dim dp As New DataProvider, n As String = Unique()
+        Dim dp As New DataProvider, n As String = Hosted.Unique()
         SignIn(dp, "attach" & n)
         Dim LinkId As Integer = AddLink(dp, "Attach" & n, AddCategory(dp, "Attach" & n, 0))
 
@@ -162,7 +158,7 @@ Public Class DataProviderTests
 
     <Test> Public Sub ReviewsAndRatings()
         If Hosted.Forward() Then Return
-        Dim dp As New DataProvider, n As String = Unique()
+        Dim dp As New DataProvider, n As String = Hosted.Unique()
         Dim UserId As Integer = SignIn(dp, "review" & n)
         Dim LinkId As Integer = AddLink(dp, "Review" & n, AddCategory(dp, "Review" & n, 0))
         Assert.AreEqual(1, dp.GetLinkRating(LinkId), "an unrated link shows one star")
@@ -183,7 +179,7 @@ Public Class DataProviderTests
 
     <Test> Public Sub Reports()
         If Hosted.Forward() Then Return
-        Dim dp As New DataProvider, n As String = Unique()
+        Dim dp As New DataProvider, n As String = Hosted.Unique()
         Dim UserId As Integer = SignIn(dp, "report" & n)
         Dim LinkId As Integer = AddLink(dp, "Report" & n, AddCategory(dp, "Report" & n, 0))
         Dim Before As Integer = dp.UnmoderatedLinks()
@@ -197,7 +193,7 @@ Public Class DataProviderTests
 
     <Test> Public Sub Accounts()
         If Hosted.Forward() Then Return
-        Dim dp As New DataProvider, n As String = Unique()
+        Dim dp As New DataProvider, n As String = Hosted.Unique()
         Dim UserId As Integer = SignIn(dp, "user" & n)
         Dim Again As RegistrationResults = dp.CreateUser("user" & n, "x", "x", "other" & n & "@example.org")
         Assert.AreEqual({False, True, False}, {Again.Success, Again.UserExists, Again.EmailExists})
@@ -239,7 +235,7 @@ Public Class DataProviderTests
 
     <Test> Public Sub StatisticsAndFeeds()
         If Hosted.Forward() Then Return
-        Dim dp As New DataProvider, n As String = Unique()
+        Dim dp As New DataProvider, n As String = Hosted.Unique()
         SignIn(dp, "stats" & n)
         Dim LinkId As Integer = AddLink(dp, "Stats" & n, AddCategory(dp, "Stats" & n, 0))
         Dim Before As Long = CLng(dp.GetBrowserCaps().Tables(0).Rows(0)("Javascript"))
@@ -257,7 +253,7 @@ Public Class DataProviderTests
 
     <Test> Public Sub SettingsAndActivation()
         If Hosted.Forward() Then Return
-        Dim dp As New DataProvider, n As String = Unique()
+        Dim dp As New DataProvider, n As String = Hosted.Unique()
         Hosted.Request("")
         Dim s As ApplicationSettings = dp.LoadSettings()
         Assert.AreEqual("Default.aspx?", s.PreLink)

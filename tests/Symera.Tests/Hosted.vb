@@ -28,6 +28,11 @@ Public Class Hosted
         End Try
     End Sub
 
+    ''' <summary>A short name that no other test uses.</summary>
+    Public Shared Function Unique() As String
+        Return Guid.NewGuid().ToString("N").Substring(0, 8)
+    End Function
+
     ''' <summary>
     ''' Makes HttpContext.Current a request for Default.aspx with the query, by the named user
     ''' (anonymous when empty).

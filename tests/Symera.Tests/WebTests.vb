@@ -6,10 +6,6 @@ Imports Symera
 ''' made through DataProvider, since the site has no screen for them.
 ''' </summary>
 Public Class WebTests
-    Private Shared Function Unique() As String
-        Return Guid.NewGuid().ToString("N").Substring(0, 8)
-    End Function
-
     ''' <summary>Registers a user whose password is "secret", with the roles given.</summary>
     Private Shared Function NewUser(ByVal Name As String, ByVal ParamArray RoleIds As Integer()) As Integer
         Dim dp As New DataProvider
@@ -70,7 +66,7 @@ Public Class WebTests
 
     <Test> Public Sub MenuShowsTheTabsThatTheUserMayUse()
         If Hosted.Forward() Then Return
-        Dim n As String = Unique()
+        Dim n As String = Hosted.Unique()
         NewUser("mod" & n, 2)
         Dim b As New Browser
         b.Open("Default.aspx?TabId=2")
@@ -84,7 +80,7 @@ Public Class WebTests
 
     <Test> Public Sub ModeratorSeesTheWaitingCount()
         If Hosted.Forward() Then Return
-        Dim n As String = Unique()
+        Dim n As String = Hosted.Unique()
         NewUser("poster" & n)
         NewLink("poster" & n, "Waiting" & n)
         Dim b As New Browser
@@ -107,7 +103,7 @@ Public Class WebTests
 
     <Test> Public Sub CategoriesAreAddedRenamedMovedAndDeleted()
         If Hosted.Forward() Then Return
-        Dim n As String = Unique(), dp As New DataProvider
+        Dim n As String = Hosted.Unique(), dp As New DataProvider
         Dim b As Browser = Admin()
         b.Open("Default.aspx?ctrl=admin&task=categories")
         b.Post("txtAddCatName", "Parent" & n, "AddButton", "Add")
@@ -127,7 +123,7 @@ Public Class WebTests
 
     <Test> Public Sub SettingsAreShownAndSaved()
         If Hosted.Forward() Then Return
-        Dim n As String = Unique()
+        Dim n As String = Hosted.Unique()
         Dim b As Browser = Admin()
         b.Open("Default.aspx?ctrl=admin&task=settings")
         StringAssert.Contains("<option selected=""selected"" value=""English.xml"">English.xml</option>", b.Html)
@@ -160,7 +156,7 @@ Public Class WebTests
 
     <Test> Public Sub EditUserDetailsPasswordStatusAndRoles()
         If Hosted.Forward() Then Return
-        Dim n As String = Unique(), dp As New DataProvider
+        Dim n As String = Hosted.Unique(), dp As New DataProvider
         Dim UserId As Integer = NewUser("edit" & n)
         Dim b As Browser = Admin(), Page As String = "Default.aspx?ctrl=admin&task=edituser&UserId=" & UserId
         b.Open(Page)
@@ -191,7 +187,7 @@ Public Class WebTests
     <Test> Public Sub ModerationApprovesAndDeletesTheCheckedLinksAndMailsThePoster()
         If Hosted.Forward() Then Return
         EnableNotify()
-        Dim n As String = Unique(), dp As New DataProvider
+        Dim n As String = Hosted.Unique(), dp As New DataProvider
         NewUser("poster" & n)
         Dim Kept As Integer = NewLink("poster" & n, "Kept" & n), Dropped As Integer = NewLink("poster" & n, "Dropped" & n)
         Dim b As Browser = Admin()
@@ -219,7 +215,7 @@ Public Class WebTests
 
     <Test> Public Sub ModerationRowCommandOpensTheLink()
         If Hosted.Forward() Then Return
-        Dim n As String = Unique()
+        Dim n As String = Hosted.Unique()
         NewUser("poster" & n)
         Dim LinkId As Integer = NewLink("poster" & n, "Open" & n)
         Dim b As Browser = Admin()
@@ -233,7 +229,7 @@ Public Class WebTests
     <Test> Public Sub EditLinkAsOwnerModeratorAndStranger()
         If Hosted.Forward() Then Return
         EnableNotify()
-        Dim n As String = Unique(), dp As New DataProvider
+        Dim n As String = Hosted.Unique(), dp As New DataProvider
         NewUser("owner" & n)
         NewUser("stranger" & n)
         Dim LinkId As Integer = NewLink("owner" & n, "Edit" & n)
@@ -277,7 +273,7 @@ Public Class WebTests
         Assert.IsTrue(b.IsDisabled("RemoveLinks"))
         Assert.IsTrue(b.IsDisabled("chkConfirm"))
         b.Post("RemoveLinks", "Remove link-backs")
-        StringAssert.DoesNotContain("Congratulations", b.Html)
+        StringAssert.Contains("alert('Please confirm your identity and link directory location')", b.Html)
     End Sub
 
     <Test> Public Sub ImportFormShowsItsFields()
