@@ -2,7 +2,7 @@
 # Starts what the program needs beside the web host: PostgreSQL with the database loaded from
 # 001_Symera/Database/schema.sql (made anew with --fresh, or when it does not exist yet), the SQL
 # Server stand-in, the SMTP stand-in and the licence server stand-in.
-# Used by scripts/test.sh (with --fresh) and scripts/start.sh.
+# Used by scripts/test.sh (with --fresh) and scripts/start.sh, after they build the solution.
 set -e
 ROOT="$(cd "$(dirname "$0")/.." && pwd)"
 RUN=/tmp/symera-run
@@ -21,7 +21,6 @@ SQL
     PGPASSWORD=symera psql -q -h 127.0.0.1 -U symera -d symera -v ON_ERROR_STOP=1 -f "$ROOT/001_Symera/Database/schema.sql" >/dev/null
 fi
 
-dotnet build -v q --nologo "$ROOT/stubs/TdsServer/TdsServer.csproj" >/dev/null
 start() { local name=$1; shift; nohup "$@" >"$RUN/$name.log" 2>&1 & echo $! >"$RUN/$name.pid"; }
 start tds dotnet "$ROOT/stubs/TdsServer/bin/Debug/net10.0/TdsServer.dll" 14330 \
     "Host=127.0.0.1;Database=symera;Username=symera;Password=symera"

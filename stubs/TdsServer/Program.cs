@@ -68,7 +68,7 @@ class Session
                     case Login7: pg.Open(); SendLoginAck(); break;
                     case Batch: Execute(Translate(Ucs2(message, AllHeadersLength(message))), new List<NpgsqlParameter>(), false); break;
                     case Rpc: RunRpc(message); break;
-                    case Attention: Send(Writer().Done(0xFD, 0x20, 0)); break;
+                    case Attention: Send(new TokenWriter().Done(0xFD, 0x20, 0)); break;
                 }
             }
         }
@@ -125,12 +125,10 @@ class Session
         stream.Flush();
     }
 
-    static TokenWriter Writer() { return new TokenWriter(); }
-
     void SendPreLogin()
     {
         // Options: VERSION, ENCRYPTION (2: not supported), INSTOPT, THREADID, MARS, terminator.
-        var w = Writer();
+        var w = new TokenWriter();
         byte[][] options = { new byte[] { 15, 0, 0x07, 0xD0, 0, 0 }, new byte[] { 2 }, new byte[] { 0 }, new byte[0], new byte[] { 0 } };
         int offset = options.Length * 5 + 1;
         for (int i = 0; i < options.Length; i++)
@@ -145,7 +143,7 @@ class Session
 
     void SendLoginAck()
     {
-        var w = Writer();
+        var w = new TokenWriter();
         w.EnvChange(1, Encoding.Unicode.GetBytes(pg.Database), true);
         w.EnvChange(7, new byte[] { 0x09, 0x04, 0xD0, 0x00, 0x34 }, false);
         w.EnvChange(4, Encoding.Unicode.GetBytes(packetSize.ToString()), true);
@@ -210,7 +208,7 @@ class Session
 
     void Execute(string sql, List<NpgsqlParameter> parameters, bool rpc)
     {
-        var w = Writer();
+        var w = new TokenWriter();
         try
         {
             using (var cmd = new NpgsqlCommand(sql, pg))
@@ -243,7 +241,7 @@ class Session
         }
         catch (PostgresException e)
         {
-            w = Writer();
+            w = new TokenWriter();
             w.Error(e.MessageText);
             w.Done(rpc ? (byte)0xFE : (byte)0xFD, 0x02, 0);
         }
