@@ -5,7 +5,6 @@ set -e
 ROOT="$(cd "$(dirname "$0")/.." && pwd)"
 RUN=/tmp/symera-run
 [ -f "$RUN/apache2.pid" ] && kill "$(cat "$RUN/apache2.pid")" 2>/dev/null || true
-pkill -f mod-mono-server4 2>/dev/null || true
 for i in $(seq 50); do (echo >/dev/tcp/127.0.0.1/8080) 2>/dev/null || break; sleep 0.2; done
 rm -rf "$RUN/www" "$RUN/mono" "$RUN/apache2.pid"
 mkdir -p "$RUN/www" "$RUN/mono"

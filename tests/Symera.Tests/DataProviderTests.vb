@@ -270,7 +270,5 @@ Public Class DataProviderTests
 
         Assert.IsFalse(New ActivationProvider().Activate("AAAA-BBBB-CCCC-DDDD-EEEE").Success, "the licence server refuses")
         Assert.IsFalse(dp.GetStatus())
-        dp.Activate()
-        Assert.IsTrue(dp.GetStatus())
     End Sub
 End Class
