@@ -7,10 +7,10 @@ Imports Symera
 ''' </summary>
 Public Class DataProviderTests
     ''' <summary>Registers the user, makes the next request theirs and returns their id.</summary>
-    Private Shared Function SignIn(ByVal dp As DataProvider, ByVal Name As String, Optional ByVal Query As String = "") As Integer
-        Assert.IsTrue(dp.CreateUser(Name, "secret", "Real " & Name, Name & "@example.org").Success)
+    Private Shared Function SignIn(ByVal Name As String, Optional ByVal Query As String = "") As Integer
+        Dim UserId As Integer = WebTests.NewUser(Name)
         Hosted.Request(Query, Name)
-        Return dp.GetUserIdFromName(Name)
+        Return UserId
     End Function
 
     Private Shared Function AddLink(ByVal dp As DataProvider, ByVal Name As String, ByVal CatId As Integer) As Integer
@@ -20,7 +20,7 @@ Public Class DataProviderTests
         Return LinkId
     End Function
 
-    Private Shared Function AddCategory(ByVal dp As DataProvider, ByVal Name As String, ByVal Parent As Integer) As Integer
+    Friend Shared Function AddCategory(ByVal dp As DataProvider, ByVal Name As String, ByVal Parent As Integer) As Integer
         dp.AddCategory(Name, Parent)
         Return CInt(dp.SearchCategories(Name).Tables(0).Rows(0)("CatId"))
     End Function
@@ -32,7 +32,7 @@ Public Class DataProviderTests
     <Test> Public Sub BrowseCategories()
         If Hosted.Forward() Then Return
         Dim dp As New DataProvider, n As String = Hosted.Unique()
-        SignIn(dp, "browse" & n)
+        SignIn("browse" & n)
         Dim Main As Integer = AddCategory(dp, "Main" & n, 0)
         Dim SubCat As Integer = AddCategory(dp, "Sub" & n, Main)
         Dim LinkId As Integer = AddLink(dp, "Link" & n, SubCat)
@@ -61,7 +61,7 @@ Public Class DataProviderTests
     <Test> Public Sub Links()
         If Hosted.Forward() Then Return
         Dim dp As New DataProvider, n As String = Hosted.Unique()
-        SignIn(dp, "links" & n)
+        SignIn("links" & n)
         Dim Cat As Integer = AddCategory(dp, "Links" & n, 0)
         Dim A As Integer = AddLink(dp, "A" & n, Cat), B As Integer = AddLink(dp, "B" & n, Cat)
         Dim Waiting As Integer = dp.AddLink("C" & n, "short", "long", "http://example.org/c")
@@ -100,7 +100,7 @@ Public Class DataProviderTests
     <Test> Public Sub SortColumnIsCheckedNotSpliced()
         If Hosted.Forward() Then Return
         Dim dp As New DataProvider, n As String = Hosted.Unique()
-        SignIn(dp, "sort" & n)
+        SignIn("sort" & n)
         Dim Cat As Integer = AddCategory(dp, "Sort" & n, 0)
         Dim A As Integer = AddLink(dp, "A" & n, Cat), B As Integer = AddLink(dp, "B" & n, Cat)
         Hosted.Request("CatId=" & Cat)
@@ -112,7 +112,7 @@ Public Class DataProviderTests
     <Test> Public Sub Search()
         If Hosted.Forward() Then Return
         Dim dp As New DataProvider, n As String = Hosted.Unique()
-        SignIn(dp, "search" & n)
+        SignIn("search" & n)
         Dim Cat As Integer = AddCategory(dp, "Found" & n, 0)
         Dim LinkId As Integer = AddLink(dp, "Found" & n, Cat)
         dp.AddLink("Found waiting " & n, "s", "d", "http://example.org/w")
@@ -124,7 +124,7 @@ Public Class DataProviderTests
     <Test> Public Sub Attachments()
         If Hosted.Forward() Then Return
         Dim dp As New DataProvider, n As String = Hosted.Unique()
-        SignIn(dp, "attach" & n)
+        SignIn("attach" & n)
         Dim LinkId As Integer = AddLink(dp, "Attach" & n, AddCategory(dp, "Attach" & n, 0))
 
         ' On disk: the database keeps the path, and deleting removes the file.
@@ -159,7 +159,7 @@ Public Class DataProviderTests
     <Test> Public Sub ReviewsAndRatings()
         If Hosted.Forward() Then Return
         Dim dp As New DataProvider, n As String = Hosted.Unique()
-        Dim UserId As Integer = SignIn(dp, "review" & n)
+        Dim UserId As Integer = SignIn("review" & n)
         Dim LinkId As Integer = AddLink(dp, "Review" & n, AddCategory(dp, "Review" & n, 0))
         Assert.AreEqual(1, dp.GetLinkRating(LinkId), "an unrated link shows one star")
         Assert.IsFalse(dp.HasUserRatedLink(LinkId))
@@ -180,7 +180,7 @@ Public Class DataProviderTests
     <Test> Public Sub Reports()
         If Hosted.Forward() Then Return
         Dim dp As New DataProvider, n As String = Hosted.Unique()
-        Dim UserId As Integer = SignIn(dp, "report" & n)
+        Dim UserId As Integer = SignIn("report" & n)
         Dim LinkId As Integer = AddLink(dp, "Report" & n, AddCategory(dp, "Report" & n, 0))
         Dim Before As Integer = dp.UnmoderatedLinks()
         dp.ReportLink("<b>spam</b>", UserId, LinkId)
@@ -194,7 +194,7 @@ Public Class DataProviderTests
     <Test> Public Sub Accounts()
         If Hosted.Forward() Then Return
         Dim dp As New DataProvider, n As String = Hosted.Unique()
-        Dim UserId As Integer = SignIn(dp, "user" & n)
+        Dim UserId As Integer = SignIn("user" & n)
         Dim Again As RegistrationResults = dp.CreateUser("user" & n, "x", "x", "other" & n & "@example.org")
         Assert.AreEqual({False, True, False}, {Again.Success, Again.UserExists, Again.EmailExists})
         Again = dp.CreateUser("other" & n, "x", "x", "user" & n & "@example.org")
@@ -236,7 +236,7 @@ Public Class DataProviderTests
     <Test> Public Sub StatisticsAndFeeds()
         If Hosted.Forward() Then Return
         Dim dp As New DataProvider, n As String = Hosted.Unique()
-        SignIn(dp, "stats" & n)
+        SignIn("stats" & n)
         Dim LinkId As Integer = AddLink(dp, "Stats" & n, AddCategory(dp, "Stats" & n, 0))
         Dim Before As Long = CLng(dp.GetBrowserCaps().Tables(0).Rows(0)("Javascript"))
         dp.InsertBrowser("Browser" & n, "Linux", True, True, False, False, True, True)

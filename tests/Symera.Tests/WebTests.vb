@@ -7,9 +7,9 @@ Imports Symera
 ''' </summary>
 Public Class WebTests
     ''' <summary>Registers a user whose password is "secret", with the roles given.</summary>
-    Private Shared Function NewUser(ByVal Name As String, ByVal ParamArray RoleIds As Integer()) As Integer
+    Friend Shared Function NewUser(ByVal Name As String, ByVal ParamArray RoleIds As Integer()) As Integer
         Dim dp As New DataProvider
-        dp.CreateUser(Name, "secret", "Real " & Name, Name & "@example.org")
+        Assert.IsTrue(dp.CreateUser(Name, "secret", "Real " & Name, Name & "@example.org").Success)
         Dim UserId As Integer = dp.GetUserIdFromName(Name)
         For Each RoleId As Integer In RoleIds
             dp.InsertRoleToUser(UserId, RoleId)
@@ -21,9 +21,9 @@ Public Class WebTests
     Private Shared Function NewLink(ByVal Owner As String, ByVal Name As String) As Integer
         Dim dp As New DataProvider
         Hosted.Request("", Owner)
-        dp.AddCategory("Category " & Name, 0)
+        Dim CatId As Integer = DataProviderTests.AddCategory(dp, "Category " & Name, 0)
         Dim LinkId As Integer = dp.AddLink(Name, "About " & Name, "", "http://example.org/" & Name)
-        dp.AddLinkToCategory(LinkId, CInt(dp.SearchCategories("Category " & Name).Tables(0).Rows(0)("CatId")))
+        dp.AddLinkToCategory(LinkId, CatId)
         Return LinkId
     End Function
 
