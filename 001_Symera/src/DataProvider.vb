@@ -1355,10 +1355,11 @@ Public Class DataProvider
         Dim lllimit As Integer = New SettingsProvider().LatestLinks
 
         Dim LatestLinksCmd As New SqlDataAdapter( _
-                "Select Distinct TOP 10 LinkName, Updated, LinkId " & _
+                "Select Distinct TOP (@Limit) LinkName, Updated, LinkId " & _
                 "From djLink_tblLinks Where Moderated = 1 " & _
                 "Order By Updated Desc", _
                 ConnectionString)
+        LatestLinksCmd.SelectCommand.Parameters.Add("@Limit", lllimit)
 
         Dim LinkDataSet As New DataSet()
         ' Fill the SqlDataAdapter
@@ -1721,7 +1722,6 @@ Public Class DataProvider
         SDesc = svr.HtmlEncode(SDesc)
         str.RemoveCommonTags()
         LDesc = str.ToString()
-        Url = svr.HtmlEncode(Url)
 
         cmd.CommandType = CommandType.StoredProcedure
         cmd.CommandText = "djLink_sp_AddLink"

@@ -5,7 +5,7 @@
         <asp:TemplateColumn><ItemTemplate><asp:CheckBox id="chkAccept" runat="server" /></ItemTemplate></asp:TemplateColumn>
         <asp:BoundColumn DataField="LinkName" HeaderText="Name" />
         <asp:BoundColumn DataField="ShortDescription" HeaderText="Description" />
-        <asp:BoundColumn DataField="Location" HeaderText="Address" />
+        <asp:TemplateColumn HeaderText="Address"><ItemTemplate><%# System.Web.HttpUtility.HtmlEncode(Eval("Location")) %></ItemTemplate></asp:TemplateColumn>
         <asp:BoundColumn DataField="UserName" HeaderText="Posted by" />
         <asp:ButtonColumn CommandName="Open" Text="Edit" />
     </Columns>

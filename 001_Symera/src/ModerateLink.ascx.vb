@@ -93,7 +93,8 @@ Public Class ModerateLink
     End Sub
 
     Private Sub AddSelected_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddSelected.Click
-        ' An empty category list leaves SelectedItem as Nothing.
+        ' An empty category list leaves SelectedItem as Nothing, and nothing to add.
+        If ddlCategories.SelectedItem Is Nothing Then Exit Sub
         Dim Name As String = ddlCategories.SelectedItem.Text
         Dim Id As Integer = CType(ddlCategories.SelectedValue, Integer)
         ' The Integer id becomes the item's string Value, which Accept_Click converts back to

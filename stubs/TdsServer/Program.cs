@@ -4,7 +4,7 @@
 // It answers PRELOGIN without encryption, takes any SQL login, runs SQL batches and RPC requests
 // (a stored procedure by name, or sp_executesql), and rewrites only the T-SQL forms that the
 // program issues: EXEC name args and a procedure call become a call of the PostgreSQL function,
-// and TOP n becomes LIMIT n.
+// and TOP n or TOP (@name) becomes LIMIT n or LIMIT @name.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -187,7 +187,7 @@ class Session
     }
 
     static readonly Regex ExecForm = new Regex(@"^\s*exec(?:ute)?\s+([\w.]+)\s*(.*?)\s*;?\s*$", RegexOptions.IgnoreCase | RegexOptions.Singleline);
-    static readonly Regex TopForm = new Regex(@"\btop\s+(\d+)\s+", RegexOptions.IgnoreCase);
+    static readonly Regex TopForm = new Regex(@"\btop\s+\(?(\d+|@\w+)\)?\s+", RegexOptions.IgnoreCase);
 
     // Rewrites the T-SQL forms that the program issues into PostgreSQL.
     public static string Translate(string sql)

@@ -14,7 +14,7 @@ Public Class DataProviderTests
     End Function
 
     Private Shared Function AddLink(ByVal dp As DataProvider, ByVal Name As String, ByVal CatId As Integer) As Integer
-        Dim LinkId As Integer = dp.AddLink(Name, "short " & Name, "<b>long</b> " & Name, "http://example.org/" & Name)
+        Dim LinkId As Integer = dp.AddLink(Name, "short " & Name, "<b>long</b> " & Name, "http://example.org/" & Name & "?a=1&b=2")
         dp.AddLinkToCategory(LinkId, CatId)
         dp.AcceptLink(LinkId)
         Return LinkId
@@ -67,12 +67,12 @@ Public Class DataProviderTests
         Dim Waiting As Integer = dp.AddLink("C" & n, "short", "long", "http://example.org/c")
 
         Dim l As LinkDirectoryLink = dp.GetLink(A)
-        Assert.AreEqual({"A" & n, "short A" & n, "long A" & n, "http://example.org/A" & n}, {l.LinkName, l.ShortDescription, l.Description, l.Location})
+        Assert.AreEqual({"A" & n, "short A" & n, "long A" & n, "http://example.org/A" & n & "?a=1&b=2"}, {l.LinkName, l.ShortDescription, l.Description, l.Location})
         Hosted.Request("LinkId=" & B & "&CatId=" & Cat, "links" & n)
         dp.ClickLink()
         dp.ClickLink()
         Assert.AreEqual(2, dp.GetLink().Clicks)
-        Assert.AreEqual("http://example.org/B" & n, dp.GetLinkLocation())
+        Assert.AreEqual("http://example.org/B" & n & "?a=1&b=2", dp.GetLinkLocation())
         Assert.AreEqual("B" & n, dp.GetModerateLink().LinkName)
         Assert.AreEqual("B" & n, dp.SelectLink(B)(0)("LinkName"))
         Assert.AreEqual({B, A}, Column(dp.GetLinksFromCategory("Clicks", "desc"), "LinkId"))

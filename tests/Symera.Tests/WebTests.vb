@@ -261,6 +261,16 @@ Public Class WebTests
         b.Open(Page)
         b.Post("__EVENTTARGET", "Accept")
         StringAssert.EndsWith("ctrl=mod", b.Url)
+
+        ' With every category deleted, the list to add from is empty and Add adds nothing.
+        b.Open("Default.aspx?ctrl=admin&task=categories")
+        Do While Regex.IsMatch(b.Html, "ddlDeleteCategories""[^>]*>\s*<option")
+            b.Post("DeleteButton", "Delete")
+        Loop
+        b.Open(Page)
+        StringAssert.DoesNotContain("<option", Regex.Match(b.Html, "ddlCategories.*?</select>", RegexOptions.Singleline).Value)
+        b.Post("AddSelected", "Add")
+        StringAssert.DoesNotContain("<option", Regex.Match(b.Html, "lstCategories.*?</select>", RegexOptions.Singleline).Value)
     End Sub
 
     <Test> Public Sub RemoveLinksStaysBehindTheLicenceCheck()
