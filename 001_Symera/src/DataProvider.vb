@@ -74,10 +74,10 @@ Public Class DataProvider
     ''' <param name="UserName">User to be checked</param>
     ''' <returns>Boolean</returns>
     Public Function UserOwnsLink(ByVal LinkId As Integer, ByVal UserName As String) As Boolean
-        Dim uprovider As Integer = GetUserIdFromName(UserName)
+        Dim UserId As Integer = GetUserIdFromName(UserName)
         Dim db As New SqlDataAdapter( _
             "SELECT LinkId FROM djLink_tblLinks WHERE LinkId=" & LinkId & _
-            " AND UserId=" & uprovider, _
+            " AND UserId=" & UserId, _
             ConnectionString)
         Dim ds As New DataSet
         db.Fill(ds)
@@ -510,14 +510,14 @@ Public Class DataProvider
     ''' <param name="LinkId">Linkid to check</param>
     ''' <returns>DataSet</returns>
     Public Function GetLinkCategories(ByVal LinkId As Integer) As DataSet
-        Dim ds As New SqlDataAdapter("exec djLink_sp_GetLinkCategories " & _
+        Dim db As New SqlDataAdapter("exec djLink_sp_GetLinkCategories " & _
                                      LinkId, ConnectionString)
-        Dim dct As New DataSet
-        ds.Fill(dct)
-        For Each dr As DataRow In dct.Tables(0).Rows()
+        Dim ds As New DataSet
+        db.Fill(ds)
+        For Each dr As DataRow In ds.Tables(0).Rows()
             dr.Item("CatName") = GetQuickNavFromCat(dr.Item("CatId"))
         Next
-        Return dct
+        Return ds
     End Function
 
     ''' <summary>
@@ -1076,8 +1076,8 @@ Public Class DataProvider
     ''' </summary>
     ''' <returns>String</returns>
     Public Function GetLinkLocation() As String
-        Dim uId As Integer = HttpContext.Current.Request.QueryString("LinkId")
-        Dim slDB As New SqlDataAdapter("SELECT Location FROM djLink_tblLinks WHERE LinkId = " & uId, ConnectionString)
+        Dim LinkId As Integer = HttpContext.Current.Request.QueryString("LinkId")
+        Dim slDB As New SqlDataAdapter("SELECT Location FROM djLink_tblLinks WHERE LinkId = " & LinkId, ConnectionString)
         Dim slDs As New DataSet
         slDB.Fill(slDs)
         Dim redirect As String
