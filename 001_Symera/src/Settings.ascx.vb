@@ -32,10 +32,8 @@ Partial Class admin_Settings
         'Check whether this is a postback or not
         'If this is not a postback, load the DropDowns and Textboxes with their respective fields
         If Me.Page.IsPostBack = False Then
-            'Declare a new dataprovider
             'Declare a new settings provider
             Dim Settings As SettingsProvider
-            Dim Cn As New DataProvider
             Settings = New SettingsProvider
             txtLatestLinks.Text = Settings.LatestLinks
             BrowserStats.Checked = Settings.RecordBrowsers
@@ -89,9 +87,9 @@ Partial Class admin_Settings
                 txtMaxLink.Enabled = False
                 txtBannedExtensions.Enabled = False
             End If
-            ' This runs after the upload check, so with mode 0 the path box is enabled even when
+            ' This runs after the upload check, so with mode Disk the path box is enabled even when
             ' uploads are turned off.
-            If CDbl(ddlUploadMode.SelectedValue) = 0 Then
+            If CType(ddlUploadMode.SelectedValue, FileUploadMode) = FileUploadMode.Disk Then
                 txtUploadPath.Enabled = True
             Else
                 txtUploadPath.Enabled = False
@@ -102,9 +100,9 @@ Partial Class admin_Settings
 
     Private Sub SaveSettings_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveSettings.Click
         'Declare a new data provider
-        Dim Settings As DataProvider
+        Dim DB As DataProvider
         Dim AppSettings As New ApplicationSettings
-        Settings = New DataProvider
+        DB = New DataProvider
 
         ' If any of these fields is not numeric, nothing is stored and the page is not redirected,
         ' so the operator keeps the typed values.
@@ -141,8 +139,7 @@ Partial Class admin_Settings
             ' This is the reverse of the joining done on load: "exe,bat" gives {"exe", "bat"}.
             ' Spaces are kept, so "exe, bat" gives " bat".
             .BannedExtensions = (txtBannedExtensions.Text).Split(",")
-            ' The list values must be numeric strings for this conversion to the enum, as CDbl on
-            ' the upload mode list also requires.
+            ' The list values must be numeric strings for this conversion to the enum.
             .OpenLinksIn = CType(ddlOpenLinksIn.SelectedValue, LinkOpenMethod)
             .ShowClicks = chkShowClicks.Checked
             .LinkOld = txtLinkOld.Text
@@ -150,7 +147,7 @@ Partial Class admin_Settings
         End With
 
         ' Store it in the database
-        Settings.ChangeSettings(AppSettings)
+        DB.ChangeSettings(AppSettings)
         ' The cached settings copy is removed only after the new values are stored, so the next
         ' read picks up the saved options.
         Cache.Remove(ConfigurationSettings.AppSettings("CacheKey"))
@@ -191,7 +188,7 @@ Partial Class admin_Settings
     End Sub
 
     Private Sub ddlUploadMode_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ddlUploadMode.SelectedIndexChanged
-        If CDbl(ddlUploadMode.SelectedValue) = 0 Then
+        If CType(ddlUploadMode.SelectedValue, FileUploadMode) = FileUploadMode.Disk Then
             txtUploadPath.Enabled = True
         Else
             txtUploadPath.Enabled = False
