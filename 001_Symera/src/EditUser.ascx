@@ -5,7 +5,7 @@
 <p>Real name <asp:TextBox id="txtRealName" runat="server" /></p>
 <p>E-mail <asp:TextBox id="txtEmail" runat="server" /></p>
 <p>New password <asp:TextBox id="txtPassword" TextMode="Password" runat="server" /> (leave empty to keep it)</p>
-<p><asp:Button id="Button1" Text="Save" runat="server" /></p>
+<p><asp:Button id="SaveChanges" Text="Save" runat="server" /></p>
 <h3>Roles</h3>
 <p><asp:ListBox id="lstRoles" runat="server" /> <asp:Button id="DeleteRole" Text="Remove role" runat="server" /></p>
 <p><asp:DropDownList id="ddlRoles" runat="server" /> <asp:Button id="AddRole" Text="Add role" runat="server" /></p>

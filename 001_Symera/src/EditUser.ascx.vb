@@ -18,7 +18,7 @@ Public Class admin_EditUser
     Protected WithEvents txtUsername As System.Web.UI.WebControls.TextBox
     Protected WithEvents txtRealName As System.Web.UI.WebControls.TextBox
     Protected WithEvents txtEmail As System.Web.UI.WebControls.TextBox
-    Protected WithEvents Button1 As System.Web.UI.WebControls.Button
+    Protected WithEvents SaveChanges As System.Web.UI.WebControls.Button
     Protected WithEvents lstRoles As System.Web.UI.WebControls.ListBox
     Protected WithEvents DeleteRole As System.Web.UI.WebControls.Button
     Protected WithEvents AddRole As System.Web.UI.WebControls.Button
@@ -43,7 +43,6 @@ Public Class admin_EditUser
     ''' </summary>
     Dim UserID As Integer = HttpContext.Current.Request.QueryString("UserId")
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim isActive As Boolean = True
         If Not Page.IsPostBack Then
             Dim dp As New DataProvider()
             Dim row As DataRow
@@ -56,7 +55,7 @@ Public Class admin_EditUser
             ' again before changing it.
             If Not userActive Then
                 StatusButton.Text = "User is suspended. Activate"
-            ElseIf userActive = isActive Then
+            Else
                 StatusButton.Text = "User is active. Suspend"
             End If
 
@@ -89,7 +88,7 @@ Public Class admin_EditUser
 
     End Sub
 
-    Private Sub SaveChanges_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click
+    Private Sub SaveChanges_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SaveChanges.Click
         Dim obj As New DataProvider()
         obj.UpdateUser(UserID, txtUsername.Text, txtRealName.Text, txtEmail.Text)
         If txtPassword.Text <> "" Then obj.ChangePassword(UserID, txtPassword.Text)

@@ -161,12 +161,12 @@ Public Class WebTests
         Dim b As Browser = Admin(), Page As String = "Default.aspx?ctrl=admin&task=edituser&UserId=" & UserId
         b.Open(Page)
         Assert.AreEqual("Real edit" & n, b.Field("txtRealName"))
-        b.Post("txtRealName", "Edited" & n, "Button1", "Save")
+        b.Post("txtRealName", "Edited" & n, "SaveChanges", "Save")
         StringAssert.Contains("<h2>Administration</h2>", b.Html)
         Assert.AreEqual("Edited" & n, dp.GetUser(UserId).Tables(0).Rows(0)("UserRealName"))
         Assert.IsTrue(dp.LoginUser("edit" & n, "secret"), "an empty password box keeps the password")
         b.Open(Page)
-        b.Post("txtPassword", "changed", "Button1", "Save")
+        b.Post("txtPassword", "changed", "SaveChanges", "Save")
         Assert.IsTrue(dp.LoginUser("edit" & n, "changed"))
 
         b.Open(Page)
