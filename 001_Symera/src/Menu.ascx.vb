@@ -43,8 +43,8 @@ Public Class Menu
             ' Rows are collected first and deleted after the loop, because deleting a freshly read
             ' row removes it from Rows and would break the For Each.
             Dim rowstodelete As DataRow() = al.ToArray(GetType(DataRow))
-            For i2 As Integer = 0 To rowstodelete.Length - 1
-                rowstodelete(i2).Delete()
+            For i As Integer = 0 To rowstodelete.Length - 1
+                rowstodelete(i).Delete()
             Next
             ' A missing TabId converts to 0 and falls back to tab 1; a non-numeric TabId throws
             ' here.

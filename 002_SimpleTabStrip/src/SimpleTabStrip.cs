@@ -84,11 +84,11 @@ namespace SimpleTabStrip
             return null;
         }
 
-        public void RemoveTab(int tabId)
+        public void RemoveTab(int index)
         {
             // Removes by list position, not by TabId. An index outside 0..Count()-1 throws
             // ArgumentOutOfRangeException.
-            this.Tabs.RemoveAt(tabId);
+            this.Tabs.RemoveAt(index);
         }
 
         public int Count()
